@@ -329,11 +329,11 @@ Public Class Form1
         ' flowPlayerPanels. Bringing it to the front makes it visible above the player panels.
         trickPanel.BringToFront()
 
-        ' Enable only current player's cards
+        ' Enable only the cards the current player still holds
         For Each btn As Button In cardButtons
             ' The underscore makes the prefix exact: "card1_" does not match buttons of any other
             ' seat.
-            btn.Enabled = btn.Name.StartsWith($"card{currentPlayerIndex}_")
+            btn.Enabled = btn.Name.StartsWith($"card{currentPlayerIndex}_") AndAlso players(currentPlayerIndex).Hand.Contains(CType(btn.Tag, Card))
 
             If btn.Enabled Then
                 ' Player's own cards - give them appropriate background
@@ -403,6 +403,10 @@ Public Class Form1
         ' A trick is complete at four cards, one per player.
         If trickCards.Count < 4 Then
             lblStatus.Text = $"Playing Phase - {players(currentPlayerIndex).Name}'s turn"
+            ' The player who just played waits for the next trick.
+            For Each btn As Button In cardButtons.Where(Function(b) b.Name.StartsWith($"card{leader}_"))
+                btn.Enabled = False
+            Next
             DisplayPlayerCards(currentPlayerIndex)
             ' Highlight current player
             HighlightCurrentPlayer()
@@ -559,7 +563,7 @@ Public Class Form1
             currentRound += 1
             currentTrick = 1
             lblRound.Text = $"Round: {currentRound}"
-            lblStatus.Text = $"Round {currentRound} complete! Click 'Deal Cards' for next round."
+            lblStatus.Text = $"Round {currentRound - 1} complete! Click 'Deal Cards' for next round."
             btnDeal.Enabled = True
             btnStartBidding.Enabled = False
             btnPlayCard.Enabled = False
@@ -593,7 +597,7 @@ Public Class Form1
         StartBiddingPhase()
     End Sub
 
-    Private Sub btnDeal2_Click(sender As Object, e As EventArgs) Handles btnDeal.Click
+    Private Sub btnDeal2_Click(sender As Object, e As EventArgs)
         CreateDeck()
         ShuffleDeck()
         DealCards()
@@ -679,7 +683,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub btnStartBidding2_Click(sender As Object, e As EventArgs) Handles btnStartBidding.Click
+    Private Sub btnStartBidding2_Click(sender As Object, e As EventArgs)
         ' Collect and validate bids
         bids.Clear()
         tricksWon.Clear()
