@@ -23,7 +23,7 @@ Public Class Form1
     Private WithEvents lblStatus As Label
     Private playerPanels As New List(Of Panel)
     ''' <summary>
-    ''' Position in Player 1's hand of the selected card button, or -1 when nothing is selected.
+    ''' Position in the hand of the player on turn of the selected card button, or -1 when nothing is selected.
     ''' </summary>
     Private selectedCardIndex As Integer = -1
 
@@ -121,6 +121,8 @@ Public Class Form1
             panel.Size = New Size(200, 200)
             panel.BackColor = Color.FromArgb(40, 40, 40)
             panel.BorderStyle = BorderStyle.FixedSingle
+            ' Eight card buttons reach below the panel's edge: scrolling brings each one into view.
+            panel.AutoScroll = True
 
             ' Player name
             Dim playerLabel As New Label()
@@ -207,13 +209,11 @@ Public Class Form1
             Return
         End If
 
-        ' The index comes from Player 1's card buttons but is applied to the hand of
-        ' players(currentPlayerIndex).
+        ' The index comes from the card buttons of players(currentPlayerIndex), whose hand it applies to.
         PlayCard(selectedCardIndex)
         ' Cleared because the card buttons are rebuilt below with new indices, so the old index no
         ' longer points at the same card.
         selectedCardIndex = -1
-        UpdatePlayerDisplays()
 
         ' The round ends only when every hand is empty; otherwise the turn passes on.
         If players.All(Function(p) p.Hand.Count = 0) Then
@@ -226,6 +226,7 @@ Public Class Form1
             currentPlayerIndex = (currentPlayerIndex + 1) Mod 4
             lblStatus.Text = players(currentPlayerIndex).Name & "'s turn"
         End If
+        UpdatePlayerDisplays()
     End Sub
 
     Private Sub ResetGame()
@@ -352,8 +353,8 @@ Public Class Form1
                 ctrl.Dispose()
             Next
 
-            ' Only show cards for Player 1
-            If i = 0 Then
+            ' Only show the cards of the player on turn
+            If i = currentPlayerIndex Then
                 ' Buttons start 100 px down, below the name, count and score labels, and move down
                 ' 30 px each, e.g. the third card sits at y = 160.
                 Dim yOffset As Integer = 100
@@ -385,7 +386,7 @@ Public Class Form1
 
         ' Update button colors for selection
         For Each panel In playerPanels
-            ' Only Player 1's panel holds card buttons, so only those are recoloured.
+            ' Only the panel of the player on turn holds card buttons, so only those are recoloured.
             For Each ctrl In panel.Controls
                 If TypeOf ctrl Is Button AndAlso ctrl.Name.StartsWith("cardBtn_") Then
                     Dim cardBtn = DirectCast(ctrl, Button)
@@ -398,7 +399,7 @@ Public Class Form1
             Next
         Next
 
-        lblStatus.Text = "Selected: " & players(0).Hand(selectedCardIndex).ToString() & " - Click 'Play Selected Card'"
+        lblStatus.Text = "Selected: " & players(currentPlayerIndex).Hand(selectedCardIndex).ToString() & " - Click 'Play Selected Card'"
     End Sub
 
     Private Sub CalculateScores()
