@@ -85,7 +85,7 @@ Public Class Form1
             .Text = "Opponent Score: 0",
             .Font = New Font("Arial", 12, FontStyle.Bold),
             .ForeColor = Color.White,
-            .Size = New Size(150, 25),
+            .Size = New Size(190, 25),
             .Location = New Point(750, 20)
         }
         pnlGameBoard.Controls.Add(lblOpponentScore)
@@ -395,7 +395,7 @@ Public Class Form1
         If playerHand.Count = 0 Then
             ' Player won the round
             MessageBox.Show("You won the round!", "Round Over", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            opponentScore += 1
+            playerScore += 1
             StartNewRound()
         Else
             ' Switch turn to opponent
@@ -452,7 +452,7 @@ Public Class Form1
             If opponentHand.Count = 0 Then
                 ' Opponent won the round
                 MessageBox.Show("Opponent won the round!", "Round Over", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                playerScore += 1
+                opponentScore += 1
                 StartNewRound()
                 ' Returns so the turn is not handed back on top of the fresh round StartNewRound
                 ' set up.
