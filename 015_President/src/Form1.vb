@@ -5,6 +5,11 @@ Public Class Form1
     Private currentCards As New List(Of Card)
     Private deck2 As New Deck()
     Private gameStarted As Boolean = False
+    ''' <summary>
+    ''' Passes still wanted to clear the table: one from each other seat that held cards when the
+    ''' cards on it were laid.
+    ''' </summary>
+    Private passesToClear As Integer = 0
 
     Private cardCheckBoxes As New List(Of CheckBox)
 
@@ -294,7 +299,7 @@ Public Class Form1
             rankLabel.Font = New Font("Arial", 14, FontStyle.Bold)
             rankLabel.ForeColor = If(card.Suit = "♥" Or card.Suit = "♦", Color.Red, Color.Black)
             rankLabel.Location = New Point(5, 5)
-            rankLabel.Size = New Size(30, 20)
+            rankLabel.Size = New Size(30, 26)
             cardPanel.Controls.Add(rankLabel)
 
             ' Card suit label
@@ -423,6 +428,7 @@ Public Class Form1
             currentCards.Add(player.Hand(index))
             player.Hand.RemoveAt(index)
         Next
+        passesToClear = players.Where(Function(p) p IsNot player AndAlso p.HasCards()).Count()
 
         UpdateCurrentCards()
 
@@ -454,19 +460,7 @@ Public Class Form1
         Dim player As Player = players(currentPlayerIndex)
         If Not player.IsHuman Then Return
 
-        Dim finishedPlayers As Integer = 0
-        For Each p As Player In players
-            If Not p.HasCards() Then finishedPlayers += 1
-        Next
-
-        ' The table is cleared only when every player except one has no cards left. Computer
-        ' passes never clear it.
-        If finishedPlayers = players.Count - 1 Then
-            ' Everyone passed, clear the table
-            currentCards.Clear()
-            UpdateCurrentCards()
-            UpdateStatus("Round cleared! New round starts.")
-        End If
+        CountPass()
 
         NextPlayer()
 
@@ -539,6 +533,7 @@ Public Class Form1
                 player.Hand.Remove(card)
                 currentCards.Add(card)
             Next
+            passesToClear = players.Where(Function(p) p IsNot player AndAlso p.HasCards()).Count()
 
             UpdateCurrentCards()
             UpdateStatus($"{player.Name} played {playedCards.Count} card(s)")
@@ -554,6 +549,7 @@ Public Class Form1
             End If
         Else
             UpdateStatus($"{player.Name} passed.")
+            CountPass()
         End If
 
         UpdatePlayerList()
@@ -564,6 +560,21 @@ Public Class Form1
         Else
             ' Continue with next computer player
             ComputerTurn()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Once every other seat still holding cards has passed since the last cards were laid, the
+    ''' table clears, and NextPlayer then comes to the seat that laid them, or, if it has finished,
+    ''' to the next seat with cards.
+    ''' </summary>
+    Private Sub CountPass()
+        passesToClear -= 1
+        If passesToClear <= 0 Then
+            ' Everyone passed, clear the table
+            currentCards.Clear()
+            UpdateCurrentCards()
+            UpdateStatus("Round cleared! New round starts.")
         End If
     End Sub
 
