@@ -184,6 +184,7 @@ Public Class Form1
 
       ' Deal initial hand (5 cards)
       playerCards.Clear()
+      selectedCardIndex = -1
       For i = 1 To 5
          ' This guard keeps dealing from failing if the deck ever holds fewer cards than are
          ' dealt.
@@ -283,7 +284,7 @@ Public Class Form1
         lblValue.Text = card.Value
         lblValue.Font = New Font("Arial", 14, FontStyle.Bold)
         lblValue.ForeColor = card.Color
-        lblValue.Size = New Size(40, 20)
+        lblValue.Size = New Size(40, 26)
         lblValue.Location = New Point(20, 10)
         lblValue.TextAlign = ContentAlignment.MiddleCenter
         panel.Controls.Add(lblValue)
@@ -321,7 +322,7 @@ Public Class Form1
       lblValue.Text = card.Value
       lblValue.Font = New Font("Arial", 14, FontStyle.Bold)
       lblValue.ForeColor = card.Color
-      lblValue.Size = New Size(40, 20)
+      lblValue.Size = New Size(40, 26)
       lblValue.Location = New Point(20, 10)
       lblValue.TextAlign = ContentAlignment.MiddleCenter
       panel.Controls.Add(lblValue)
