@@ -444,6 +444,8 @@ Public Class Form1
         gameStarted = True
         startButton.Enabled = False
         startButton.Text = "Game in Progress"
+        ' New players and a new deck: each game starts at 0.
+        InitializeGame()
         
         ' Deal cards and display
         DealCards()
