@@ -271,21 +271,26 @@ Public Class form1
     End Sub
 
     Private Sub DisplayFoundationPile(index As Integer)
+        ' One paint handler at most, removed first, so only the current top card is drawn.
+        RemoveHandler foundationPictures(index).Paint, AddressOf FoundationPicture_Paint
         If foundationPiles(index).Count > 0 Then
-            ' Show only the top card
-            Dim topCard As Card = foundationPiles(index)(foundationPiles(index).Count - 1)
-
             ' Set the image for the foundation PictureBox
             foundationPictures(index).BackColor = Color.White
 
-            ' Add a paint event handler to draw the card
-            AddHandler foundationPictures(index).Paint,
-                Sub(sender, e) DrawCard(e.Graphics, topCard, New Rectangle(0, 0, CARD_WIDTH, CARD_HEIGHT))
+            ' Add a paint event handler to draw the top card
+            AddHandler foundationPictures(index).Paint, AddressOf FoundationPicture_Paint
         Else
             ' Empty foundation pile
             foundationPictures(index).BackColor = Color.LightGray
             foundationPictures(index).Image = Nothing
         End If
+        foundationPictures(index).Invalidate()
+    End Sub
+
+    Private Sub FoundationPicture_Paint(sender As Object, e As PaintEventArgs)
+        ' Substring(10) strips "Foundation" from the Tag and leaves the pile number.
+        Dim pile As List(Of Card) = foundationPiles(Integer.Parse(DirectCast(sender, PictureBox).Tag.ToString().Substring(10)))
+        DrawCard(e.Graphics, pile(pile.Count - 1), New Rectangle(0, 0, CARD_WIDTH, CARD_HEIGHT))
     End Sub
 
     Private Sub DisplayTableauPile(index As Integer)
@@ -622,7 +627,7 @@ Public Class form1
             ' Check if the card can be moved to a foundation pile
             For i As Integer = 0 To 3
                 If foundationPictures(i).Bounds.Contains(dropPoint) Then
-                    If CanMoveToFoundation(dragCard, i) Then
+                    If CanMoveToFoundation(dragCard, i) AndAlso CardsOnDraggedCard().Count = 0 Then
                         MoveCardToFoundation(i)
                         moved = True
                     End If
@@ -678,11 +683,13 @@ Public Class form1
     End Sub
 
     Private Sub MoveCardToTableau(tableauIndex As Integer)
-        ' Remove the card from the source pile
+        Dim carried As List(Of Card) = CardsOnDraggedCard()
+        ' Remove the card, with the cards on it, from the source pile
         RemoveDraggedCardFromSource()
 
-        ' Add the card to the tableau pile
+        ' Add the card to the tableau pile, and the cards that lay on it on top
         tableauPiles(tableauIndex).Add(dragCard)
+        tableauPiles(tableauIndex).AddRange(carried)
 
         ' Check if we need to turn over a new card in the source pile
         RevealNextTableauCard(dragSourcePile)
@@ -699,9 +706,17 @@ Public Class form1
         ElseIf dragSourcePile.StartsWith("Tableau") Then
             ' Substring(7) strips "Tableau" and leaves the pile number.
             Dim index As Integer = Integer.Parse(dragSourcePile.Substring(7))
-            tableauPiles(index).RemoveAt(dragSourceIndex)
+            tableauPiles(index).RemoveRange(dragSourceIndex, tableauPiles(index).Count - dragSourceIndex)
         End If
     End Sub
+
+    ''' <summary>
+    ''' The cards that lie on the dragged card; only a tableau card can have any.
+    ''' </summary>
+    Private Function CardsOnDraggedCard() As List(Of Card)
+        If Not dragSourcePile.StartsWith("Tableau") Then Return New List(Of Card)()
+        Return tableauPiles(Integer.Parse(dragSourcePile.Substring(7))).Skip(dragSourceIndex + 1).ToList()
+    End Function
 
     Private Sub RevealNextTableauCard(sourcePile As String)
         ' Check if the source pile is a tableau pile and turn over its top card
