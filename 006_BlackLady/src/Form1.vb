@@ -85,6 +85,8 @@ Public Class Form1
             playerPanels(i).Size = playerSizes(i)
             playerPanels(i).BorderStyle = BorderStyle.FixedSingle
             playerPanels(i).BackColor = Color.LightGreen
+            ' A hand wraps to a second row below the panel's edge: scrolling brings it into view.
+            playerPanels(i).AutoScroll = True
 
             ' Create player label
             playerLabels(i) = New Label()
