@@ -71,10 +71,13 @@ Public Class Form1
         pnlPlayer1 = New Panel()
         pnlPlayer1.BackColor = Color.FromArgb(0, 100, 0)
         pnlPlayer1.BorderStyle = BorderStyle.FixedSingle
+        ' 26 cards are wider than the panel: scrolling brings each one into view.
+        pnlPlayer1.AutoScroll = True
 
         pnlPlayer2 = New Panel()
         pnlPlayer2.BackColor = Color.FromArgb(0, 100, 0)
         pnlPlayer2.BorderStyle = BorderStyle.FixedSingle
+        pnlPlayer2.AutoScroll = True
 
         pnlCenter = New Panel()
         pnlCenter.BackColor = Color.FromArgb(0, 100, 0)
@@ -420,6 +423,8 @@ Public Class Form1
 
         ' Update status display
         lblStatus.Text = $"Player {currentPlayer}'s turn. Cards: P1={player1Hand.Count}, P2={player2Hand.Count}"
+        ' When the player on turn holds no card one rank from a pile, Spit! lays each player's next card.
+        btnSpit.Enabled = Not If(currentPlayer = 1, player1Hand, player2Hand).Any(Function(c) centerPiles.Any(Function(p) p.Count = 0 OrElse IsValidPlay(p.Last(), c)))
 
         ' Check for win
         If player1Hand.Count = 0 Then
@@ -469,8 +474,8 @@ Public Class Form1
 
             gameActive = True
             currentPlayer = 1
-            UpdateGame()
             btnSpit.Enabled = False
+            UpdateGame()
         End If
     End Sub
 
