@@ -440,10 +440,10 @@ Public Partial Class Form1
             ' Move to next player
             currentPlayerIndex = (currentPlayerIndex + 1) Mod players.Count
 
-            ' Check if all players have emptied their hands
-            If players.All(Function(p) p.Hand.Count = 0) Then
-                ' Reached only when every hand is empty; the turn has already passed on, so the
-                ' highlighted panel is the next player's.
+            ' Check if the player who just played has emptied the hand
+            If currentPlayer.Hand.Count = 0 Then
+                ' The others keep their cards for Score Round; the turn has already passed on, so
+                ' the highlighted panel is the next player's.
                 gamePhase2 = GamePhase.Scoring
                 playButton.Enabled = False
                 scoreButton.Enabled = True
