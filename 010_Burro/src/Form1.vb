@@ -83,6 +83,8 @@ Public Class Form1
         pnlPlayerHand.Size = New Size(800, 150)
         pnlPlayerHand.BackColor = Color.FromArgb(0, 100, 0) ' Slightly darker green
         pnlPlayerHand.BorderStyle = BorderStyle.FixedSingle
+        ' Past nine cards the hand is wider than the panel: scrolling brings each card into view.
+        pnlPlayerHand.AutoScroll = True
         Me.Controls.Add(pnlPlayerHand)
 
         ' Create new game button
