@@ -1,6 +1,9 @@
 Imports System.Reflection
 Imports Xunit
 
+' Windows Forms wants one thread: the game tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The base of each game's tests: opens its Form1 as the start does, and after each test
 ''' closes it, answering Yes to whatever its closing asks.
