@@ -4,10 +4,6 @@ Imports Game = BlackLady.Form1
 Public Class BlackLadyTests
     Inherits GameTest
 
-    Private Shared Function Btn(game As Game, name As String) As Button
-        Return CType(GetF(game, name), Button)
-    End Function
-
     Private Shared Function Hand(game As Game, seat As Integer) As List(Of String)
         Return CType(CType(GetF(game, "playerHands"), Array).GetValue(seat), List(Of String))
     End Function

@@ -71,6 +71,11 @@ Public Module Helpers
         End Try
     End Function
 
+    ''' <summary>A private button of a form, by its field's name.</summary>
+    Public Function Btn(target As Object, name As String) As Button
+        Return CType(GetF(target, name), Button)
+    End Function
+
     ''' <summary>The items of a private list, whatever their type.</summary>
     Public Function Items(list As Object) As List(Of Object)
         Return CType(list, IEnumerable).Cast(Of Object).ToList()

@@ -5,10 +5,6 @@ Imports Game = OhHell2.Form1
 Public Class OhHell2Tests
     Inherits GameTest
 
-    Private Shared Function Btn(game As Game, name As String) As Button
-        Return CType(GetF(game, name), Button)
-    End Function
-
     ''' <summary>New Game, then Deal Cards for the round.</summary>
     Private Function Deal(Optional round As Integer = 1) As Game
         Dim game = Open(Of Game)()

@@ -4,10 +4,6 @@ Imports Game = Spit.Form1
 Public Class SpitTests
     Inherits GameTest
 
-    Private Shared Function Btn(game As Game, name As String) As Button
-        Return CType(GetF(game, name), Button)
-    End Function
-
     Private Shared Function Status(game As Game) As String
         Return CType(GetF(game, "lblStatus"), Label).Text
     End Function

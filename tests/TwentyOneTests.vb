@@ -5,10 +5,6 @@ Imports Game = _21.Form1
 Public Class TwentyOneTests
     Inherits GameTest
 
-    Private Shared Function Btn(game As Game, name As String) As Button
-        Return CType(GetF(game, name), Button)
-    End Function
-
     Private Shared Function Status(game As Game) As String
         Return CType(GetF(game, "lblGameStatus"), Label).Text
     End Function
