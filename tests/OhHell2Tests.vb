@@ -40,8 +40,9 @@ Public Class OhHell2Tests
         Return CType(GetF(game, "cardButtons"), List(Of Button)).Where(Function(b) Not b.IsDisposed AndAlso b.Enabled).ToList()
     End Function
 
-    ''' <summary>The player on turn clicks a card: the first, or the one with the text.</summary>
+    ''' <summary>The player on turn clicks a card, the first or the one with the text; all can be reached.</summary>
     Private Shared Sub Play(game As Game, Optional text As String = Nothing)
+        Assert.All(Playable(game), Sub(b) Assert.True(b.Parent.DisplayRectangle.Contains(b.Bounds)))
         Click(Playable(game).First(Function(b) text Is Nothing OrElse b.Text = text))
     End Sub
 

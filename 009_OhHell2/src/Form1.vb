@@ -112,8 +112,10 @@ Public Class Form1
 
         For i As Integer = 0 To PLAYER_COUNT - 1
             ' Player panel
+            ' A hand of more than six cards reaches below the panel's edge: scrolling brings it into view.
             Dim playerPanel As New Panel With {
             .Size = New Size(200, 240),
+            .AutoScroll = True,
             .BorderStyle = BorderStyle.FixedSingle,
             .BackColor = Color.LightGreen
         }
