@@ -139,8 +139,10 @@ Public Class Form1
         pnlGameBoard.Controls.Add(lblPlayerCards)
         
         ' Player Cards Flow Panel
+        ' Past six cards the hand wraps below the panel's edge: scrolling brings it into view.
         flowPlayerCards = New FlowLayoutPanel With {
             .Size = New Size(400, 120),
+            .AutoScroll = True,
             .Location = New Point(275, 430),
             .BackColor = Color.Transparent
         }
