@@ -45,7 +45,7 @@ Public Class BurroTests
         Assert.Equal(7, first.PlayerHand.Count)
         Assert.Equal(1, first.DiscardCount)
         Assert.Equal(44, first.DeckCount)
-        Click(CType(GetF(game, "btnNewGame"), Button))
+        Click(Btn(game, "btnNewGame"))
         Assert.NotSame(first, Rules(game))
         Assert.Equal(7, Rules(game).PlayerHand.Count)
         Assert.Equal("Your turn! Play a card or draw from the deck.", Status(game))
@@ -69,7 +69,7 @@ Public Class BurroTests
     Public Sub DrawingTakesTheTopAndAnEmptyDeckReshufflesTheDiscardsUnderTheTop()
         Dim game = Open(Of Game)()
         Dim top = Pile(game, "deck")(0)
-        Click(CType(GetF(game, "btnDrawCard"), Button))
+        Click(Btn(game, "btnDrawCard"))
         Assert.Same(top, Rules(game).PlayerHand(7))
         top = Pile(game, "deck")(0)
         Click(CType(GetF(game, "deckCard"), Control))
@@ -107,7 +107,7 @@ Public Class BurroTests
     <Fact>
     Public Sub QuitCloses()
         Dim game = Open(Of Game)()
-        Click(CType(GetF(game, "btnQuit"), Button))
+        Click(Btn(game, "btnQuit"))
         Assert.False(game.Visible)
     End Sub
 End Class

@@ -13,7 +13,7 @@ Public Class KlaverjassenTests
 
     Private Function Started() As Game
         Dim game = Open(Of Game)()
-        Click(CType(GetF(game, "startButton"), Button))
+        Click(Btn(game, "startButton"))
         Return game
     End Function
 
@@ -26,6 +26,20 @@ Public Class KlaverjassenTests
         Dim card = Items(GetF(game, "deck")).First(Function(c) CInt(c.Rank) = rank AndAlso CInt(c.Suit) = suit)
         card.Owner = owner
         Return card
+    End Function
+
+    ''' <summary>
+    ''' Lays a trick of the deck's cards (rank, suit pairs), played by seats 1 to 4 in turn,
+    ''' scores it, and returns what the status then says.
+    ''' </summary>
+    Private Shared Function Evaluate(game As Game, ParamArray rankSuits() As Integer) As String
+        Dim trick = GetF(game, "trick")
+        trick.Clear()
+        For owner = 0 To 3
+            trick.Add(CardOf(game, rankSuits(2 * owner), rankSuits(2 * owner + 1), owner))
+        Next
+        CallM(game, "EvaluateTrick")
+        Return Status(game)
     End Function
 
     ''' <summary>Your card buttons whose card may be played now.</summary>
@@ -80,33 +94,13 @@ Public Class KlaverjassenTests
     Public Sub TrickGoesToTrumpJackAndNineHighOrTheLedSuit()
         Dim game = Started()
         SetF(game, "trumpSuit", Hearts)
-        Dim trick = GetF(game, "trick")
         ' The lone trump wins: Player 3, 10 + 11 + 0 + 2 points.
-        For Each c In {CardOf(game, 10, Clubs, 0), CardOf(game, 14, Clubs, 1), CardOf(game, 9, Hearts, 2), CardOf(game, 11, Clubs, 3)}
-            trick.Add(c)
-        Next
-        CallM(game, "EvaluateTrick")
-        Assert.Equal("Player 3 wins the trick! 23 points to Team 1", Status(game))
+        Assert.Equal("Player 3 wins the trick! 23 points to Team 1", Evaluate(game, 10, Clubs, 14, Clubs, 9, Hearts, 11, Clubs))
         ' Among trumps the jack beats the nine, and the nine the ace.
-        trick.Clear()
-        For Each c In {CardOf(game, 14, Spades, 0), CardOf(game, 9, Hearts, 1), CardOf(game, 14, Hearts, 2), CardOf(game, 11, Hearts, 3)}
-            trick.Add(c)
-        Next
-        CallM(game, "EvaluateTrick")
-        Assert.Equal("Player 4 wins the trick! 24 points to Team 2", Status(game))
-        trick.Clear()
-        For Each c In {CardOf(game, 9, Hearts, 0), CardOf(game, 14, Hearts, 1), CardOf(game, 13, Spades, 2), CardOf(game, 10, Hearts, 3)}
-            trick.Add(c)
-        Next
-        CallM(game, "EvaluateTrick")
-        Assert.StartsWith("Player 1 wins the trick!", Status(game))
+        Assert.Equal("Player 4 wins the trick! 24 points to Team 2", Evaluate(game, 14, Spades, 9, Hearts, 14, Hearts, 11, Hearts))
+        Assert.StartsWith("Player 1 wins the trick!", Evaluate(game, 9, Hearts, 14, Hearts, 13, Spades, 10, Hearts))
         ' Without trump, the led suit's highest; another suit's ace takes nothing.
-        trick.Clear()
-        For Each c In {CardOf(game, 7, Clubs, 0), CardOf(game, 14, Spades, 1), CardOf(game, 8, Clubs, 2), CardOf(game, 13, Diamonds, 3)}
-            trick.Add(c)
-        Next
-        CallM(game, "EvaluateTrick")
-        Assert.Equal("Player 3 wins the trick! 15 points to Team 1", Status(game))
+        Assert.Equal("Player 3 wins the trick! 15 points to Team 1", Evaluate(game, 7, Clubs, 14, Spades, 8, Clubs, 13, Diamonds))
         Assert.Equal(23 + 15, CInt(Seat(game, 2).Score))
     End Sub
 
@@ -121,7 +115,7 @@ Public Class KlaverjassenTests
         Dim team1 = scores(0) + scores(2), team2 = scores(1) + scores(3)
         Assert.Equal(120, team1 + team2)
         Assert.Equal({$"Game Finished|Game Over!{vbCrLf}{vbCrLf}Team 1: {team1} points{vbCrLf}Team 2: {team2} points{vbCrLf}{vbCrLf}{If(team1 > team2, "Team 1", "Team 2")} wins!"}, shown)
-        Dim start = CType(GetF(game, "startButton"), Button)
+        Dim start = Btn(game, "startButton")
         Assert.Equal("New Game", start.Text)
         Click(start)
         Assert.Equal("Current Player: 1 | Team 1: 0 | Team 2: 0", Status(game))
