@@ -76,6 +76,9 @@ Public Class OhHell2Tests
     <Fact>
     Public Sub BidsAreCheckedOnceAndNoKeepsBiddingOpen()
         Dim game = Deal()
+        ' A card clicked before the bids are in is not played.
+        Click(CType(GetF(game, "cardButtons"), List(Of Button))(0))
+        Assert.Single(CType(GetF(game, "players"), List(Of Player))(0).Hand)
         Assert.Equal({"Bid Required|Player 1 must enter a bid!"}, Bid(game, "", "0", "0", "0"))
         Assert.Equal({"Invalid Bid|Please enter a valid number for bid"}, Bid(game, "0", "x", "0", "0"))
         Assert.Equal({"Invalid Bid|Bid must be between 0 and 1"}, Bid(game, "0", "0", "2", "0"))
@@ -84,6 +87,10 @@ Public Class OhHell2Tests
         Assert.All(CType(GetF(game, "bidTextBoxes"), List(Of TextBox)), Sub(t) Assert.True(t.Visible))
         Assert.Empty(Bid(game, "0", "0", "0", "0"))
         Assert.Equal("Playing Phase - Player 1's turn to lead", Status(game))
+        For played = 1 To 4
+            Play(game)
+        Next
+        Assert.StartsWith("Round 1 complete!", Status(game))
     End Sub
 
     <Fact>

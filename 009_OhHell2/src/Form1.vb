@@ -299,6 +299,9 @@ Public Class Form1
 
         ' Disable other controls during bidding
         btnPlayCard.Enabled = False
+        For Each btn As Button In cardButtons
+            btn.Enabled = False
+        Next
         ' This button submits the bids, so it stays enabled throughout bidding.
         btnStartBidding.Enabled = True
     End Sub
