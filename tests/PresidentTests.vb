@@ -102,6 +102,9 @@ Public Class PresidentTests
         Click(Btn(game, "btnPass"))
         Assert.Equal(0, CInt(GetF(game, "currentPlayerIndex")))
         Assert.Equal("Cards on table: None", Table(game))
+        ' Your last card: you are out, and your hand shows nothing.
+        Assert.StartsWith("Final Rankings", Boxes(Sub() Play(game, 0)).Single())
+        Assert.Empty(AllOf(Of CheckBox)(CType(GetF(game, "pnlPlayerHand"), Control)))
     End Sub
 
     <Fact>
@@ -123,5 +126,7 @@ Public Class PresidentTests
             Assert.Single(rankings.Split({vbCrLf}, StringSplitOptions.None).Where(Function(l) l.EndsWith(title)))
         Next
         Assert.True(Btn(game, "btnStartGame").Enabled)
+        Click(Btn(game, "btnStartGame"))
+        Assert.Equal("Cards on table: None", Table(game))
     End Sub
 End Class

@@ -248,6 +248,7 @@ Public Class Form1
         ' Update UI
         UpdatePlayerList()
         UpdatePlayerHand()
+        UpdateCurrentCards()
         UpdateStatus("Game started! You go first.")
         UpdateCurrentPlayer()
 
@@ -437,6 +438,7 @@ Public Class Form1
             UpdateStatus("Congratulations! You won this round!")
             ' The rank is assigned before EndTurn, so the player list there shows the new title.
             player.Rank = GetNextRank()
+            UpdatePlayerHand()
             EndTurn()
         Else
             UpdatePlayerHand()
