@@ -478,6 +478,7 @@ Public Class Form1
         ' Check if game is over (first to 5 points)
         If playerScore >= 5 Or opponentScore >= 5 Then
             Dim winner As String = If(playerScore >= 5, "Player", "Opponent")
+            UpdateCardDisplays()
             MessageBox.Show(winner & " wins the game!", "Game Over", MessageBoxButtons.OK, MessageBoxIcon.Information)
             gameStarted = False
             btnStartGame.Enabled = True
