@@ -88,6 +88,10 @@ Public Class KlaverjassenTests
             Assert.DoesNotContain(firstValid(i - 1), Items(Seat(game, i).Hand))
             Assert.Equal(7, Items(Seat(game, i).Hand).Count)
         Next
+        ' The four cards stay on the table, each wholly inside it.
+        Dim table = CType(GetF(game, "tablePanel"), Panel)
+        Assert.Equal({card.Text}.Concat(firstValid.Select(Function(c) CStr(CallM(game, "GetCardSymbol", c)))), table.Controls.Cast(Of Control).Select(Function(c) c.Text))
+        Assert.All(table.Controls.Cast(Of Control), Sub(c) Assert.True(table.ClientRectangle.Contains(c.Bounds)))
     End Sub
 
     <Fact>
@@ -119,5 +123,6 @@ Public Class KlaverjassenTests
         Assert.Equal("New Game", start.Text)
         Click(start)
         Assert.Equal("Current Player: 1 | Team 1: 0 | Team 2: 0", Status(game))
+        Assert.Empty(CType(GetF(game, "tablePanel"), Panel).Controls)
     End Sub
 End Class

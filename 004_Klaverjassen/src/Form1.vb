@@ -234,15 +234,14 @@ Public Class Form1
             
             ' Position cards in a circle around the center
             Dim angle As Double = i * Math.PI / 2  ' 90 degrees between cards
-            Dim radius As Integer = 100
-            ' Worked example for i = 0: angle 0 gives x = 400 + 100 - 40 = 460 and y = 200 + 0 -
-            ' 60 = 140. The Double result is rounded to Integer on assignment.
-            Dim x As Integer = TABLE_CENTER_X + radius * Math.Cos(angle) - CARD_WIDTH / 2
-            Dim y As Integer = TABLE_CENTER_Y + radius * Math.Sin(angle) - CARD_HEIGHT / 2
+            Dim radius As Integer = 80
+            ' The circle is centred in the table panel, so all four cards lie wholly inside it.
+            ' Worked example for i = 0 on the 500 x 300 panel: x = 250 + 80 - 40 = 290 and
+            ' y = 150 + 0 - 60 = 90. The Double result is rounded to Integer on assignment.
+            Dim x As Integer = tablePanel.Width / 2 + radius * Math.Cos(angle) - CARD_WIDTH / 2
+            Dim y As Integer = tablePanel.Height / 2 + radius * Math.Sin(angle) - CARD_HEIGHT / 2
             
-            ' Continuing the example, i = 0 ends at (260, -10) and i = 1 ends at (160, 90) inside
-            ' the panel.
-            cardButton.Location = New Point(x - TABLE_CENTER_Y, y - 150) ' Adjust for table panel position
+            cardButton.Location = New Point(x, y)
             tablePanel.Controls.Add(cardButton)
         Next
     End Sub
@@ -250,6 +249,8 @@ Public Class Form1
     Private Sub Card_Click(sender As Object, e As EventArgs)
         ' Clicks are ignored before Start Game and whenever it is not the human's turn.
         If Not gameStarted OrElse currentPlayer <> 0 Then Return
+        ' The last trick stays on the table until your next card is clicked.
+        If trick.Count = 4 Then trick.Clear()
         
         Dim cardButton As Button = CType(sender, Button)
         Dim clickedCard As Card = CType(cardButton.Tag, Card)
@@ -268,9 +269,6 @@ Public Class Form1
             ' Check if trick is complete
             If trick.Count = 4 Then
                 EvaluateTrick()
-                ' The trick is cleared only after EvaluateTrick has totalled its points.
-                trick.Clear()
-                DisplayTable()
                 
                 ' Set next player
                 currentPlayer = DetermineNextPlayer()
@@ -337,8 +335,6 @@ Public Class Form1
         ' Check if trick is complete
         If trick.Count = 4 Then
             EvaluateTrick()
-            trick.Clear()
-            DisplayTable()
             
             ' Set next player
             currentPlayer = DetermineNextPlayer()
@@ -444,8 +440,10 @@ Public Class Form1
         gameStarted = True
         startButton.Enabled = False
         startButton.Text = "Game in Progress"
-        ' New players and a new deck: each game starts at 0.
+        ' New players and a new deck: each game starts at 0, with the last game's trick cleared.
         InitializeGame()
+        trick.Clear()
+        DisplayTable()
         
         ' Deal cards and display
         DealCards()
