@@ -70,7 +70,7 @@ Public Class SpitTests
         ' 5♠ and 9♠ against 4♠ and 7♥; the second holds A♥ (14) against a king.
         SetTable(game, {5, 9}, {14, 30}, 4, 20)
         ClickCard(game, 2, 14)
-        Assert.Equal({5, 9}, Hand(game, 1))
+        Assert.Equal({14, 30}, Hand(game, 2))
         ClickCard(game, 1, 9)
         Assert.Equal("Invalid move! Try another card.", Status(game))
         ClickCard(game, 1, 5)
@@ -87,6 +87,9 @@ Public Class SpitTests
         Dim game = Spat()
         SetTable(game, {5, 9}, {14, 30}, 1, 20)
         Assert.True(Btn(game, "btnSpit").Enabled)
+        ' A later Spit! hands the stuck turn to the other player.
+        Click(Btn(game, "btnSpit"))
+        Assert.Equal(2, CInt(GetF(game, "currentPlayer")))
         For Each button In {"btnNewGame", "btnDeal", "btnSpit"}
             Click(Btn(game, button))
         Next

@@ -424,7 +424,13 @@ Public Class Form1
         ' Update status display
         lblStatus.Text = $"Player {currentPlayer}'s turn. Cards: P1={player1Hand.Count}, P2={player2Hand.Count}"
         ' When the player on turn holds no card one rank from a pile, Spit! lays each player's next card.
-        btnSpit.Enabled = Not If(currentPlayer = 1, player1Hand, player2Hand).Any(Function(c) centerPiles.Any(Function(p) p.Count = 0 OrElse IsValidPlay(p.Last(), c)))
+        Dim canPlay As Boolean = False
+        For Each card As Integer In If(currentPlayer = 1, player1Hand, player2Hand)
+            For i As Integer = 0 To 1
+                If centerPiles(i).Count = 0 OrElse IsValidPlay(centerPiles(i).Last(), card) Then canPlay = True
+            Next
+        Next
+        btnSpit.Enabled = Not canPlay
 
         ' Check for win
         If player1Hand.Count = 0 Then
@@ -472,8 +478,9 @@ Public Class Form1
             centerPiles(1).Add(player2Hand(0))
             player2Hand.RemoveAt(0)
 
+            ' The first Spit! of a game starts with player 1; a later one hands the stuck turn on.
+            If gameActive Then SwitchPlayer() Else currentPlayer = 1
             gameActive = True
-            currentPlayer = 1
             btnSpit.Enabled = False
             UpdateGame()
         End If
