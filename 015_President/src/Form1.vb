@@ -432,16 +432,15 @@ Public Class Form1
         passesToClear = players.Where(Function(p) p IsNot player AndAlso p.HasCards()).Count()
 
         UpdateCurrentCards()
+        UpdatePlayerHand()
 
         ' Check if player finished
         If player.Hand.Count = 0 Then
             UpdateStatus("Congratulations! You won this round!")
             ' The rank is assigned before EndTurn, so the player list there shows the new title.
             player.Rank = GetNextRank()
-            UpdatePlayerHand()
             EndTurn()
         Else
-            UpdatePlayerHand()
             UpdatePlayerList()
             NextPlayer()
 
