@@ -3,7 +3,6 @@ Public Class Form1
     Const CARD_WIDTH As Integer = 80
     Const CARD_HEIGHT As Integer = 120
     Const PLAYER_HAND_TOP As Integer = 400
-    Const TABLE_CENTER_X As Integer = 400
     Const TABLE_CENTER_Y As Integer = 200
     
     ' Game state variables
