@@ -178,6 +178,12 @@ Partial Public Class Form1
         End If
     End Sub
     Private Sub UpdateDisplay()
+        ' The old cards are disposed, so their window handles do not pile up over a game.
+        For Each panel In {drawPilePanel, discardPilePanel, playerHandPanel, meldAreaPanel}
+            For Each old As Control In panel.Controls.Cast(Of Control)().ToList()
+                old.Dispose()
+            Next
+        Next
         drawPilePanel.Controls.Clear()
         discardPilePanel.Controls.Clear()
         playerHandPanel.Controls.Clear()
@@ -240,7 +246,7 @@ Partial Public Class Form1
         For Each meld In playerMelds
             Dim meldGroupPanel As New Panel() With {
                 .Location = New Point(xPos, 10),
-                .Size = New Size(200, 100),
+                .Size = New Size(Math.Max(200, 10 + meld.Count * 55), 100),
                 .BackColor = Color.LightGreen,
                 .BorderStyle = BorderStyle.FixedSingle
             }
@@ -261,7 +267,7 @@ Partial Public Class Form1
                 meldX += 55
             Next
             meldAreaPanel.Controls.Add(meldGroupPanel)
-            xPos += 210
+            xPos += meldGroupPanel.Width + 10
         Next
         UpdateButtonStates()
     End Sub
