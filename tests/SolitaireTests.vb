@@ -80,9 +80,11 @@ Public Class SolitaireTests
         Dim game = Open(Of Game)()
         Dim stock = CType(GetF(game, "stockPicture"), Control)
         Dim first = Items(PileOf(game, "stockPile")).Take(3).ToList()
+        Dim oldCard = ColumnCard(game, 0, 0)
         For clicks = 1 To 8
             CallM(stock, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
         Next
+        Assert.True(oldCard.IsDisposed)
         Dim waste = Items(PileOf(game, "wastePile"))
         Assert.Equal(24, waste.Count)
         Assert.Equal(first, waste.Take(3))

@@ -218,6 +218,7 @@ Public Class form1
             If TypeOf ctrl Is PictureBox AndAlso ctrl.Tag IsNot Nothing AndAlso
                 (DirectCast(ctrl.Tag, String).StartsWith("Card_") OrElse DirectCast(ctrl.Tag, String).StartsWith("WasteCard_")) Then
                 Controls.Remove(ctrl)
+                ctrl.Dispose()
             End If
         Next
 
@@ -303,6 +304,8 @@ Public Class form1
             If TypeOf ctrl Is PictureBox AndAlso ctrl.Tag IsNot Nothing AndAlso
                 DirectCast(ctrl.Tag, String).StartsWith("TableauCard_" & index & "_") Then
                 Controls.Remove(ctrl)
+                ' Disposed, so a redraw leaves no window handle behind.
+                ctrl.Dispose()
             End If
         Next
 
@@ -344,21 +347,21 @@ Public Class form1
         g.DrawRectangle(Pens.Black, rect)
 
         ' Draw the card details
-        Dim font As New Font("Arial", 12)
-        Dim brush As Brush = If(card.GetColor() = Color.Red, Brushes.Red, Brushes.Black)
+        Using font As New Font("Arial", 12), bigFont As New Font("Arial", 20)
+            Dim brush As Brush = If(card.GetColor() = Color.Red, Brushes.Red, Brushes.Black)
 
-        ' Draw rank in top-left corner
-        g.DrawString(card.GetRankSymbol(), font, brush, 5, 5)
+            ' Draw rank in top-left corner
+            g.DrawString(card.GetRankSymbol(), font, brush, 5, 5)
 
-        ' Draw suit in top-left corner (with smaller font)
-        g.DrawString(card.Suit.Substring(0, 1), font, brush, 5, 25)
+            ' Draw suit in top-left corner (with smaller font)
+            g.DrawString(card.Suit.Substring(0, 1), font, brush, 5, 25)
 
-        ' Draw a larger symbol in the center
-        Dim bigFont As New Font("Arial", 20)
-        Dim suitSymbol As String = GetSuitSymbol(card.Suit)
-        ' Offsets the symbol about 10 px from the centre. On a 73 x 97 card it is drawn at (26,
-        ' 38).
-        g.DrawString(suitSymbol, bigFont, brush, rect.Width \ 2 - 10, rect.Height \ 2 - 10)
+            ' Draw a larger symbol in the center
+            Dim suitSymbol As String = GetSuitSymbol(card.Suit)
+            ' Offsets the symbol about 10 px from the centre. On a 73 x 97 card it is drawn at (26,
+            ' 38).
+            g.DrawString(suitSymbol, bigFont, brush, rect.Width \ 2 - 10, rect.Height \ 2 - 10)
+        End Using
     End Sub
 
     Private Function GetSuitSymbol(suit As String) As String
