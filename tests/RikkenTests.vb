@@ -14,6 +14,10 @@ Public Class RikkenTests
         Return AllOf(Of Button)(CType(GetF(game, "playerPanels"), List(Of Panel))(seat)).Where(Function(b) b.Name.StartsWith("cardBtn_")).ToList()
     End Function
 
+    Private Shared Function TrickPanel(game As Game) As Panel
+        Return game.Controls.OfType(Of Panel).Single(Function(p) p.Location = New Point(400, 250))
+    End Function
+
     Private Function Dealt() As Game
         Dim game = Open(Of Game)()
         Click(Btn(game, "btnStartGame"))
@@ -25,7 +29,10 @@ Public Class RikkenTests
     Public Sub StartGameResetsAndEnablesDeal()
         Dim game = Dealt()
         CType(GetF(game, "players"), List(Of Player))(1).Score = 30
+        Click(CardButtons(game, 0)(0))
+        Click(Btn(game, "btnPlayCard"))
         Click(Btn(game, "btnStartGame"))
+        Assert.Equal("Current Trick (0 cards)", AllOf(Of Label)(TrickPanel(game)).Single().Text)
         Assert.Equal(32, CType(GetF(game, "deck"), List(Of Card)).Count)
         Assert.All(CType(GetF(game, "players"), List(Of Player)), Sub(p) Assert.Equal(0, p.Score + p.Hand.Count))
         Assert.Empty(CType(GetF(game, "trickCards"), List(Of Card)))
@@ -77,6 +84,9 @@ Public Class RikkenTests
             Assert.Contains(card.ToString(), Status(game))
             Click(Btn(game, "btnPlayCard"))
             Assert.Same(card, CType(GetF(game, "trickCards"), List(Of Card)).Last())
+            Dim shown = AllOf(Of Label)(TrickPanel(game))
+            Assert.Equal(play Mod 4 + 2, shown.Count)
+            Assert.All(shown, Sub(l) Assert.True(l.Right <= TrickPanel(game).ClientSize.Width))
         Next
         Assert.Equal("Round over! Click 'Start Game' to play again.", Status(game))
         Assert.True(Btn(game, "btnStartGame").Enabled)

@@ -12,7 +12,7 @@ Public Class Form1
     ''' </summary>
     Private currentPlayerIndex As Integer = 0
     ''' <summary>
-    ''' Cards played so far, in play order, as drawn by UpdateTrickDisplay.
+    ''' Cards of the current trick, in play order, as drawn by UpdateTrickDisplay.
     ''' </summary>
     Private trickCards As New List(Of Card)
 
@@ -241,6 +241,7 @@ Public Class Form1
         players.Clear()
         InitializeGame()
         trickCards.Clear()
+        UpdateTrickDisplay()
         currentPlayerIndex = 0
         selectedCardIndex = -1
         UpdatePlayerDisplays()
@@ -272,6 +273,9 @@ Public Class Form1
         ' An index outside the current hand is ignored and nothing is played.
         If cardIndex >= 0 AndAlso cardIndex < currentPlayer.Hand.Count Then
             Dim card = currentPlayer.Hand(cardIndex)
+            ' A trick is four cards: the fifth starts a new one, so a finished trick stays shown
+            ' until the next card.
+            If trickCards.Count = 4 Then trickCards.Clear()
             trickCards.Add(card)
             currentPlayer.Hand.RemoveAt(cardIndex)
 
@@ -287,7 +291,10 @@ Public Class Form1
             If TypeOf ctrl Is Panel AndAlso CType(ctrl.Location, Point) = New Point(400, 250) Then
                 Dim panel = DirectCast(ctrl, Panel)
                 ' This clears every control, including the original title label, which is why the
-                ' label is recreated below.
+                ' label is recreated below. The old labels are disposed to release their handles.
+                For Each old As Control In panel.Controls.Cast(Of Control)().ToList()
+                    old.Dispose()
+                Next
                 panel.Controls.Clear()
 
                 ' Re-add the center label
