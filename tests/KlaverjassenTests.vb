@@ -105,6 +105,8 @@ Public Class KlaverjassenTests
         Assert.StartsWith("Player 1 wins the trick!", Evaluate(game, 9, Hearts, 14, Hearts, 13, Spades, 10, Hearts))
         ' Without trump, the led suit's highest; another suit's ace takes nothing.
         Assert.Equal("Player 3 wins the trick! 15 points to Team 1", Evaluate(game, 7, Clubs, 14, Spades, 8, Clubs, 13, Diamonds))
+        ' Outside trump the ten ranks just below the ace, above the king.
+        Assert.StartsWith("Player 2 wins the trick!", Evaluate(game, 13, Clubs, 10, Clubs, 12, Clubs, 7, Clubs))
         Assert.Equal(23 + 15, CInt(Seat(game, 2).Score))
     End Sub
 
@@ -118,7 +120,7 @@ Public Class KlaverjassenTests
         Dim scores = Enumerable.Range(0, 4).Select(Function(i) CInt(Seat(game, i).Score)).ToList()
         Dim team1 = scores(0) + scores(2), team2 = scores(1) + scores(3)
         Assert.Equal(120, team1 + team2)
-        Assert.Equal({$"Game Finished|Game Over!{vbCrLf}{vbCrLf}Team 1: {team1} points{vbCrLf}Team 2: {team2} points{vbCrLf}{vbCrLf}{If(team1 > team2, "Team 1", "Team 2")} wins!"}, shown)
+        Assert.Equal({$"Game Finished|Game Over!{vbCrLf}{vbCrLf}Team 1: {team1} points{vbCrLf}Team 2: {team2} points{vbCrLf}{vbCrLf}{If(team1 > team2, "Team 1 wins!", If(team2 > team1, "Team 2 wins!", "It's a tie!"))}"}, shown)
         Dim start = Btn(game, "startButton")
         Assert.Equal("New Game", start.Text)
         Click(start)

@@ -168,8 +168,11 @@ Public Class Form1
     End Sub
 
     Private Sub DisplayPlayerHands()
-        ' Clear existing controls
+        ' Clear existing controls, disposing them so their window handles are released
         For Each handPanel In playerHandPanels
+            For Each old As Control In handPanel.Controls.Cast(Of Control)().ToList()
+                old.Dispose()
+            Next
             handPanel.Controls.Clear()
         Next
         
@@ -217,7 +220,10 @@ Public Class Form1
     End Sub
 
     Private Sub DisplayTable()
-        ' Clear existing controls
+        ' Clear existing controls, disposing them so their window handles are released
+        For Each old As Control In tablePanel.Controls.Cast(Of Control)().ToList()
+            old.Dispose()
+        Next
         tablePanel.Controls.Clear()
         
         ' Display cards in the current trick
@@ -364,8 +370,8 @@ Public Class Form1
             
             ' If both are trump, higher trump wins
             If currentCard.Suit = trumpSuit AndAlso highestCard.Suit = trumpSuit Then
-                ' Trump order from GetCardValue is Jack 100, Nine 90, Ace 14, King 13, Queen 12,
-                ' Ten 10, Eight 8, Seven 7.
+                ' Trump order from GetCardValue is Jack 100, Nine 90, Ace 15, Ten 14, King 13,
+                ' Queen 12, Eight 8, Seven 7.
                 If GetCardValue(currentCard) > GetCardValue(highestCard) Then
                     highestCard = currentCard
                 End If
@@ -425,6 +431,9 @@ Public Class Form1
             If theCard.Rank = CardRank.Jack Then Return 100  ' Trump Jack is highest
             If theCard.Rank = CardRank.Nine Then Return 90   ' Trump Nine is second highest
         End If
+        ' In every suit the Ten ranks just below the Ace and above the King
+        If theCard.Rank = CardRank.Ten Then Return 14
+        If theCard.Rank = CardRank.Ace Then Return 15
         
         Return value
     End Function
@@ -472,13 +481,13 @@ Public Class Form1
         Dim team1Score As Integer = players(0).Score + players(2).Score
         Dim team2Score As Integer = players(1).Score + players(3).Score
         
-        ' The comparison is strict, so a tie is reported as a win for Team 2.
-        Dim winningTeam As String = If(team1Score > team2Score, "Team 1", "Team 2")
+        ' Equal scores are reported as a tie.
+        Dim winningTeam As String = If(team1Score > team2Score, "Team 1 wins!", If(team2Score > team1Score, "Team 2 wins!", "It's a tie!"))
         
         MessageBox.Show($"Game Over!{vbCrLf}{vbCrLf}" &
                        $"Team 1: {team1Score} points{vbCrLf}" &
                        $"Team 2: {team2Score} points{vbCrLf}{vbCrLf}" &
-                       $"{winningTeam} wins!",
+                       winningTeam,
                         "Game Finished",
                         MessageBoxButtons.OK,
                         MessageBoxIcon.Information)
@@ -528,8 +537,8 @@ Public Class Form1
     End Enum
 
     ''' <summary>
-    ''' The numeric values matter: GetCardValue compares them directly and GetCardSymbol prints 7 to
-    ''' 10.
+    ''' The numeric values matter: GetCardValue compares them directly, apart from the Ten and Ace,
+    ''' and GetCardSymbol prints 7 to 10.
     ''' </summary>
     Private Enum CardRank
         Seven = 7
