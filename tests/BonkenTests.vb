@@ -56,7 +56,9 @@ Public Class BonkenTests
     <Fact>
     Public Sub AskingTakesTheFirstHoldersMatchesOrGoesFish()
         Dim game = Started({"5 Hearts", "9 Clubs"}, {"5 Spades", "2 Clubs"}, {"5 Diamonds"}, {"King Clubs"})
+        Dim oldCard = CType(GetF(game, "cardButtons"), List(Of Button))(0)
         AskFor(game, "5 Hearts")
+        Assert.True(oldCard.IsDisposed)
         Assert.Equal("You got 1 5(s) from AI Player 1!", Status(game))
         Assert.Equal({"5 Hearts", "9 Clubs", "5 Spades"}, Names(Seats(game)(0).Hand))
         Assert.Equal({"5 Diamonds"}, Names(Seats(game)(2).Hand))
@@ -75,12 +77,17 @@ Public Class BonkenTests
 
     <Fact>
     Public Sub DrawTakesOneCardAndPassesTheTurn()
-        Dim game = Started({"5 Hearts"}, {"2 Clubs"}, {"3 Clubs"}, {"4 Clubs"})
+        Dim game = Started({"5 Hearts"}, {}, {"3 Clubs"}, {"4 Clubs"})
         Dim top = Items(GetF(game, "deck"))(0)
         Click(Btn(game, "drawButton"))
         CType(GetF(game, "turnTimer"), Timer).Stop()
         Assert.Same(top, Items(Seats(game)(0).Hand)(1))
+        ' A seat with an empty hand still gets its turn while the deck lasts, and draws.
         Assert.Equal(1, CInt(GetF(game, "currentPlayerIndex")))
+        top = Items(GetF(game, "deck"))(0)
+        CallM(game, "AITurn", Nothing, EventArgs.Empty)
+        CType(GetF(game, "turnTimer"), Timer).Stop()
+        Assert.Same(top, Items(Seats(game)(1).Hand).Single())
     End Sub
 
     <Fact>

@@ -305,7 +305,10 @@ Public Class Form1
             Dim scoreLabel = scoreLabels(i)
 
             ' Clearing the hand panel removes the previous card buttons and card backs before they
-            ' are rebuilt from the current hand.
+            ' are rebuilt from the current hand; they are disposed to release their handles.
+            For Each old As Control In panel.Controls.Cast(Of Control)().ToList()
+                old.Dispose()
+            Next
             panel.Controls.Clear()
             scoreLabel.Text = $"Score: {player.Score}"
 
@@ -514,11 +517,11 @@ Public Class Form1
         ' Move to the next player
         currentPlayerIndex = (currentPlayerIndex + 1) Mod players.Count
 
-        ' Skip players with empty hands
+        ' Skip players with empty hands once the deck is empty too; before that they draw
         Dim skipCount = 0
         ' skipCount caps the search at one full lap. If every hand is empty the loop stops instead
         ' of spinning, and the index ends where it started.
-        While players(currentPlayerIndex).Hand.Count = 0 AndAlso skipCount < players.Count
+        While players(currentPlayerIndex).Hand.Count = 0 AndAlso deck.Count = 0 AndAlso skipCount < players.Count
             currentPlayerIndex = (currentPlayerIndex + 1) Mod players.Count
             skipCount += 1
         End While
@@ -602,7 +605,11 @@ Public Class Form1
                 UpdateUI()
             End If
         Else
-            ' Player has no cards, end turn
+            ' Player has no cards: it draws one while the deck lasts, then the turn ends
+            If deck.Count > 0 Then
+                aiPlayer.Hand.Add(deck(0))
+                deck.RemoveAt(0)
+            End If
             NextPlayer()
             UpdateUI()
         End If
