@@ -72,6 +72,13 @@ Public Class BlackLadyTests
         Next
         Assert.Equal({"|Player 2 wins the trick! (14 points)"}, shown)
         Assert.Equal(14, CType(GetF(game, "scores"), Integer())(1))
+        ' The winner leads the next trick, and its cards are told by seat from there.
+        Assert.Equal("Player 2's turn", CType(GetF(game, "lblStatus"), Label).Text)
+        shown.Clear()
+        For Each card In {"3C", "4C", "5C", "2C"}
+            shown.AddRange(Play(game, card))
+        Next
+        Assert.Equal("|Player 4 wins the trick! (0 points)", shown(0))
     End Sub
 
     <Fact>

@@ -204,6 +204,8 @@ Public Class Form1
             ' The loop runs backwards because disposing a control removes it from the collection.
             For i As Integer = panel.Controls.Count - 1 To 0 Step -1
                 If TypeOf panel.Controls(i) Is PictureBox Then
+                    ' The card's bitmap is disposed with it.
+                    DirectCast(panel.Controls(i), PictureBox).Image?.Dispose()
                     panel.Controls(i).Dispose()
                 End If
             Next
@@ -236,6 +238,8 @@ Public Class Form1
                 Dim suit As String = GetSuitSymbol(playerHands(playerIndex)(i).Substring(playerHands(playerIndex)(i).Length - 1))
                 Dim suitFont As New Font("Arial", 20)
                 g.DrawString(suit, suitFont, textColor, 15, 30)
+                cardFont.Dispose()
+                suitFont.Dispose()
             End Using
             card.Image = bmp
 
@@ -335,7 +339,12 @@ Public Class Form1
             For Each c As Control In Me.Controls
                 ' This matches the center panel's tag "CenterCard"; played cards tagged
                 ' "CenterCard_n" sit inside that panel, so clearing its controls removes them.
+                ' They are disposed, with their bitmaps, to release their handles.
                 If c.Tag IsNot Nothing AndAlso c.Tag.ToString().StartsWith("CenterCard") Then
+                    For Each played As PictureBox In c.Controls.OfType(Of PictureBox)().ToList()
+                        played.Image.Dispose()
+                        played.Dispose()
+                    Next
                     c.Controls.Clear()
                 End If
             Next
@@ -386,6 +395,8 @@ Public Class Form1
             Dim suit As String = GetSuitSymbol(card.Substring(card.Length - 1))
             Dim suitFont As New Font("Arial", 20)
             g.DrawString(suit, suitFont, textColor, 15, 30)
+            cardFont.Dispose()
+            suitFont.Dispose()
         End Using
         playedCard.Image = bmp
 
@@ -408,14 +419,16 @@ Public Class Form1
         Dim winningCard As String = trickCards(0)
 
         For i As Integer = 1 To 3
-            ' trickCards(i) was always played by player i: every trick starts with player 0,
-            ' because play opens at 0 and moves on one seat per card, so four cards bring it back
-            ' to 0.
+            ' trickCards(i) was played i seats after the leader: four cards bring currentPlayer
+            ' back to the leader, so the seat is (currentPlayer + i) Mod 4.
             If IsCardHigher(trickCards(i), winningCard, trickSuit) Then
                 winningCard = trickCards(i)
                 winningPlayer = i
             End If
         Next
+        winningPlayer = (currentPlayer + winningPlayer) Mod 4
+        ' The winner leads the next trick.
+        currentPlayer = winningPlayer
 
         ' Calculate points for this trick
         Dim points As Integer = 0
