@@ -209,7 +209,12 @@ Public Class Form1
     End Sub
 
     Private Sub DisplayCards()
-        ' Clear existing cards from panels
+        ' Clear existing cards from panels, disposing them to release their handles
+        For Each panel In {pnlPlayer1, pnlPlayer2, pnlCenter}
+            For Each old As Control In panel.Controls.Cast(Of Control)().ToList()
+                old.Dispose()
+            Next
+        Next
         pnlPlayer1.Controls.Clear()
         pnlPlayer2.Controls.Clear()
         pnlCenter.Controls.Clear()
