@@ -342,6 +342,10 @@ Public Partial Class Form1
     End Sub
 
     Private Sub DisplayCurrentPlayerHand()
+        ' The old card buttons are disposed, so their window handles do not pile up.
+        For Each old As Control In cardPanel.Controls.Cast(Of Control)().ToList()
+            old.Dispose()
+        Next
         cardPanel.Controls.Clear()
 
         Dim currentPlayer As Player = players(currentPlayerIndex)
