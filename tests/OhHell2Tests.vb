@@ -130,7 +130,14 @@ Public Class OhHell2Tests
 
     <Fact>
     Public Sub GameIsOverAfterRoundThirteen()
-        Dim game = Deal(13)
+        Dim game = Open(Of Game)()
+        ' Round 13 deals every card, so no trump is left over from an earlier round.
+        SetF(game, "trumpSuit", 2)
+        Click(Btn(game, "btnNewGame"))
+        SetF(game, "currentRound", 13)
+        Click(Btn(game, "btnDeal"))
+        Assert.Equal(-1, CInt(GetF(game, "trumpSuit")))
+        Assert.Equal("Trump: None", CType(GetF(game, "lblTrump"), Label).Text)
         Bid(game, "13", "0", "1", "0")
         For played = 1 To 52
             Play(game)

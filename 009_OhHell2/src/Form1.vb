@@ -106,6 +106,10 @@ Public Class Form1
     End Sub
 
     Private Sub CreatePlayerPanels()
+        ' The old panels are disposed with their controls, to release their handles.
+        For Each old As Control In flowPlayerPanels.Controls.Cast(Of Control)().ToList()
+            old.Dispose()
+        Next
         flowPlayerPanels.Controls.Clear()
         playerPanels.Clear()
         bidTextBoxes.Clear()
@@ -244,6 +248,10 @@ Public Class Form1
             ' The trump card is only looked at, not removed, and nobody holds it.
             trumpSuit = deck(0).Suit
             lblTrump.Text = $"Trump: {SUITS(trumpSuit)}"
+        Else
+            ' Every card is dealt, so this round has no trump.
+            trumpSuit = -1
+            lblTrump.Text = "Trump: None"
         End If
 
         ' Display first player's cards
