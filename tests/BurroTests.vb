@@ -57,7 +57,9 @@ Public Class BurroTests
         SetTable(game, "5♠", "9♣", "5♥", "8♦", "K♣", "2♥")
         ClickCard(game, 0)
         Assert.Equal("Invalid move! Cannot play 9 of ♣. Must match ♠ or 5 or play an 8.", Status(game))
+        Dim oldCard = CType(GetF(game, "playerCards"), List(Of CardControl))(0)
         ClickCard(game, 1)
+        Assert.True(oldCard.IsDisposed)
         Assert.Equal("Card played: 5 of ♥", Status(game))
         ClickCard(game, 1)
         Assert.Equal("Eight played! Suit changed to ♣", Status(game))
@@ -102,6 +104,10 @@ Public Class BurroTests
         SetTable(game, "5♠", "6♠")
         Boxes(Sub() ClickCard(game, 0), DialogResult.Yes)
         Assert.Equal(7, Rules(game).PlayerHand.Count)
+        ' An empty deck ends nothing while discards under the top can be reshuffled.
+        SetTable(game, "5♠", "6♠", "7♣")
+        Pile(game, "deck").Clear()
+        Assert.Empty(Boxes(Sub() ClickCard(game, 0)))
     End Sub
 
     <Fact>

@@ -46,15 +46,18 @@ Public Class BurroGame
         End Get
     End Property
 
+    ''' <summary>
+    ''' An empty deck can still be drawn from while DrawCard has discards under the top to reshuffle.
+    ''' </summary>
     Public ReadOnly Property CanDrawCard As Boolean
         Get
-            Return deck.Count > 0
+            Return deck.Count > 0 OrElse discardPile.Count > 1
         End Get
     End Property
 
     Public ReadOnly Property IsGameOver As Boolean
         Get
-            Return PlayerHand.Count = 0 OrElse deck.Count = 0
+            Return PlayerHand.Count = 0 OrElse Not CanDrawCard
         End Get
     End Property
 

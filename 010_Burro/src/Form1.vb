@@ -122,19 +122,22 @@ Public Class Form1
     ''' existing ones.
     ''' </summary>
     Private Sub UpdateDisplay()
-        ' Clear existing cards
+        ' Clear existing cards, disposing them so their window handles are released
         For Each shownCard In playerCards
             pnlPlayerHand.Controls.Remove(shownCard)
+            shownCard.Dispose()
         Next
         playerCards.Clear()
 
         If discardCard IsNot Nothing Then
             pnlDiscardPile.Controls.Remove(discardCard)
+            discardCard.Dispose()
             discardCard = Nothing
         End If
 
         If deckCard IsNot Nothing Then
             pnlDeck.Controls.Remove(deckCard)
+            deckCard.Dispose()
             deckCard = Nothing
         End If
 
