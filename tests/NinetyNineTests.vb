@@ -24,6 +24,15 @@ Public Class NinetyNineTests
         CType(GetF(game, name), Button).PerformClick()
     End Sub
 
+    ''' <summary>Runs the message loop for a while, so the game's timers tick.</summary>
+    Private Shared Sub Wait(milliseconds As Integer)
+        Dim until = Date.Now.AddMilliseconds(milliseconds)
+        While Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+    End Sub
+
     ''' <summary>Starts a game; Reset after the test stops the computers' pending turns.</summary>
     Private Function Started() As Game
         Dim game = Open(Of Game)()
@@ -55,6 +64,12 @@ Public Class NinetyNineTests
         Assert.False(HandButtons(game)(0).Visible)
         Assert.Contains("Player 3 played " & card, Log(game))
         Assert.Equal(3, CInt(GetF(game, "currentPlayer")))
+        ' The trick is cleared before the next computer plays a second later, and that card stays.
+        CallM(game, "AIPlay")
+        Wait(1500)
+        Dim table = CType(GetF(game, "tableCards"), List(Of PictureBox))
+        Assert.True(table(0).Visible)
+        Assert.False(table(3).Visible)
         Press(game, "resetButton")
     End Sub
 
@@ -108,6 +123,11 @@ Public Class NinetyNineTests
     <Fact>
     Public Sub ResetEndsTheGame()
         Dim game = Started()
+        Press(game, "resetButton")
+        ' A computer's turn pending from before the reset plays nothing in the next game.
+        Press(game, "startButton")
+        Wait(1500)
+        Assert.Equal(1, CInt(GetF(game, "currentPlayer")))
         Press(game, "resetButton")
         Assert.False(CBool(GetF(game, "gameStarted")))
         Assert.All(HandButtons(game), Sub(b) Assert.False(b.Visible))

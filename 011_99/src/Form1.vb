@@ -19,6 +19,10 @@ Public Class Form1
     Private values() As String = {"2", "3", "4", "5", "6", "7", "8", "9", "10", "J", "Q", "K", "A"}
     Private aiHands As New Dictionary(Of Integer, List(Of String))
     Private rnd As New Random()
+    ''' <summary>
+    ''' Counts the resets, so a computer's turn timer left from before a reset plays nothing.
+    ''' </summary>
+    Private gameNumber As Integer = 0
 
     ' Constructor
     Public Sub New()
@@ -224,11 +228,12 @@ Public Class Form1
             ' The handler stops and disposes its own timer before calling AIPlay, so the timer
             ' fires exactly once.
             Dim turnTimer As New Timer()
+            Dim game As Integer = gameNumber
             turnTimer.Interval = 1000
             AddHandler turnTimer.Tick, Sub(s, ev)
                                            turnTimer.Stop()
                                            turnTimer.Dispose()
-                                           AIPlay()
+                                           If game = gameNumber Then AIPlay()
                                        End Sub
             turnTimer.Start()
         End If
@@ -313,6 +318,7 @@ Public Class Form1
 
         ' Play card to the table
         tableCards(currentPlayer).BackColor = Color.White
+        tableCards(currentPlayer).Image?.Dispose()
         tableCards(currentPlayer).Image = CreateCardImage(cardCode)
         tableCards(currentPlayer).Visible = True
 
@@ -357,9 +363,10 @@ Public Class Form1
         ' If next player is AI, play their turn
         If currentPlayer <> 2 And gameStarted Then
             Dim turnTimer As New Timer()
+            Dim game As Integer = gameNumber
             turnTimer.Interval = 1000
             AddHandler turnTimer.Tick, Sub(s, ev)
-                                           AIPlay()
+                                           If game = gameNumber Then AIPlay()
                                            turnTimer.Stop()
                                            turnTimer.Dispose()
                                        End Sub
@@ -394,6 +401,7 @@ Public Class Form1
 
         ' Play the card
         tableCards(currentPlayer).BackColor = Color.White
+        tableCards(currentPlayer).Image?.Dispose()
         tableCards(currentPlayer).Image = CreateCardImage(chosenCardCode)
         tableCards(currentPlayer).Visible = True
 
@@ -427,11 +435,12 @@ Public Class Form1
         ' If next player is AI, play their turn
         If currentPlayer <> 2 Then
             Dim turnTimer As New Timer()
+            Dim game As Integer = gameNumber
             turnTimer.Interval = 1000
             AddHandler turnTimer.Tick, Sub(s, ev)
                                            turnTimer.Stop()
                                            turnTimer.Dispose()
-                                           AIPlay()
+                                           If game = gameNumber Then AIPlay()
                                        End Sub
             turnTimer.Start()
         End If
@@ -468,13 +477,15 @@ Public Class Form1
         ' Animate or highlight the card collection for the trick
         LogMessage("Trick completed!")
 
-        ' Wait a moment before continuing
+        ' Wait a moment before continuing: half a second, so the table is clear before the next
+        ' computer plays one second after the trick
         Dim clearTimer As New Timer()
-        clearTimer.Interval = 2000
+        clearTimer.Interval = 500
         AddHandler clearTimer.Tick, Sub(s, ev)
                                         ' Clear table cards
                                         For Each card As PictureBox In tableCards
                                             card.Visible = False
+                                            card.Image?.Dispose()
                                             card.Image = Nothing
                                         Next
                                         clearTimer.Stop()
@@ -512,6 +523,7 @@ Public Class Form1
     Private Sub ResetGame(sender As Object, e As EventArgs)
         ' Reset game state
         gameStarted = False
+        gameNumber += 1
 
         ' Hide all player cards
         For Each card As Button In playerCards
@@ -521,6 +533,7 @@ Public Class Form1
         ' Clear table cards
         For Each card As PictureBox In tableCards
             card.Visible = False
+            card.Image?.Dispose()
             card.Image = Nothing
         Next
 
