@@ -137,6 +137,12 @@ Public Class Form1
         deck.Clear()
         playerCards.Clear()
         dealerCards.Clear()
+        ' The old labels are disposed, to release their handles.
+        For Each panel In {pnlPlayerCards, pnlDealerCards}
+            For Each old As Control In panel.Controls.Cast(Of Control)().ToList()
+                old.Dispose()
+            Next
+        Next
         pnlPlayerCards.Controls.Clear()
         pnlDealerCards.Controls.Clear()
         currentPlayerScore = 0
@@ -277,15 +283,17 @@ Public Class Form1
     End Sub
 
     Private Sub UpdateButtonStates(enabled As Boolean)
-        ' Passing True does not re-enable the buttons once gameOver is set. New Game is never
-        ' disabled.
+        ' Passing True does not re-enable the buttons once gameOver is set. New Game is disabled
+        ' only while the dealer draws.
         btnHit.Enabled = enabled AndAlso Not gameOver
         btnStand.Enabled = enabled AndAlso Not gameOver
     End Sub
 
     Private Sub DealerPlay()
-        ' The buttons are disabled first because DoEvents below can process queued clicks.
+        ' The buttons are disabled first because DoEvents below can process queued clicks; New
+        ' Game too, so no new game starts inside the dealer's draw.
         UpdateButtonStates(False)
+        btnNewGame.Enabled = False
 
         ' The dealer stands on any 17, including one that counts an ace as 11.
         While currentDealerScore < 17
@@ -295,6 +303,7 @@ Public Class Form1
             Application.DoEvents()
             System.Threading.Thread.Sleep(500)
         End While
+        btnNewGame.Enabled = True
 
         DetermineWinner()
     End Sub
