@@ -253,7 +253,12 @@ Public Class Form1
     ''' hand. Run this after any change to a hand, or the Tags will point at the wrong cards.
     ''' </summary>
     Private Sub UpdateCardDisplays()
-        ' Clear existing cards
+        ' Clear existing cards, disposing them to release their handles
+        For Each flow In {flowPlayerCards, flowOpponentCards}
+            For Each old As Control In flow.Controls.Cast(Of Control)().ToList()
+                old.Dispose()
+            Next
+        Next
         flowPlayerCards.Controls.Clear()
         flowOpponentCards.Controls.Clear()
         

@@ -221,7 +221,12 @@ Public Class Form1
    End Sub
 
    Private Sub UpdateDisplay()
-      ' Clear panels
+      ' Clear panels, disposing the old cards to release their handles
+      For Each panel In {playerHandPanel, discardPilePanel, deckPanel}
+         For Each old As Control In panel.Controls.Cast(Of Control)().ToList()
+            old.Dispose()
+         Next
+      Next
       playerHandPanel.Controls.Clear()
       discardPilePanel.Controls.Clear()
       deckPanel.Controls.Clear()

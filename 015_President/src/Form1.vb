@@ -271,6 +271,10 @@ Public Class Form1
     End Sub
 
     Private Sub UpdatePlayerHand()
+        ' The old check boxes are disposed, to release their handles.
+        For Each old As Control In pnlPlayerHand.Controls.Cast(Of Control)().ToList()
+            old.Dispose()
+        Next
         pnlPlayerHand.Controls.Clear()
         cardCheckBoxes.Clear()
 
