@@ -3,7 +3,7 @@ Public Class Form1
     Const CARD_WIDTH As Integer = 80
     Const CARD_HEIGHT As Integer = 120
     Const PLAYER_HAND_TOP As Integer = 400
-    Const TABLE_CENTER_Y As Integer = 200
+    Const TABLE_LEFT As Integer = 200
     
     ' Game state variables
     Private deck As New List(Of Card)
@@ -67,7 +67,7 @@ Public Class Form1
         ' Table panel for displaying played cards
         tablePanel = New Panel()
         tablePanel.Size = New Size(500, 300)
-        tablePanel.Location = New Point(TABLE_CENTER_Y, 150)
+        tablePanel.Location = New Point(TABLE_LEFT, 150)
         tablePanel.BackColor = Color.ForestGreen
         tablePanel.BorderStyle = BorderStyle.FixedSingle
         Me.Controls.Add(tablePanel)
