@@ -191,7 +191,7 @@ Public Class Form1
             setsLabel.ForeColor = Color.DarkGreen
             setsLabel.Location = New Point(170, 40)
             setsLabel.Size = New Size(100, 20)
-            setsLabel.Name = $"setsLabel"
+            setsLabel.Name = "setsLabel"
             panel.Controls.Add(setsLabel)
 
             ' Create current player indicator
@@ -244,9 +244,9 @@ Public Class Form1
             ' k ranges over 0..n inclusive, so a card can stay in place. On the first pass n is
             ' 51, and any of the 52 positions may swap into the last slot.
             Dim k As Integer = random.Next(n + 1)
-            Dim value As Card = deck(k)
+            Dim temp As Card = deck(k)
             deck(k) = deck(n)
-            deck(n) = value
+            deck(n) = temp
         End While
     End Sub
 
