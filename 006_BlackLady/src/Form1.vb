@@ -260,8 +260,7 @@ Public Class Form1
     End Sub
 
     Private Function GetCardDisplay(card As String) As String
-        Dim value As String = card.Substring(0, card.Length - 1)
-        Return value
+        Return card.Substring(0, card.Length - 1)
     End Function
 
     Private Function GetSuitSymbol(suit As String) As String
