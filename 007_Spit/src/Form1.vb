@@ -122,7 +122,7 @@ Public Class Form1
 
         ' Center piles panel in the middle
         pnlCenter.Size = New Size(ClientSize.Width - 40, 150)
-        pnlCenter.Location = New Point(20, CARD_WIDTH)
+        pnlCenter.Location = New Point(20, 60)
 
         lblCenterPiles.Size = New Size(150, 20)
         lblCenterPiles.Location = New Point(pnlCenter.Left, pnlCenter.Top - 25)
