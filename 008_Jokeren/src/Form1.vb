@@ -11,7 +11,7 @@ Public Partial Class Form1
     ''' Only DealButton_Click checks this phase; the other handlers rely on which buttons are
     ''' enabled.
     ''' </summary>
-    Private gamePhase2 As GamePhase = GamePhase.NotStarted
+    Private currentPhase As GamePhase = GamePhase.NotStarted
 
     ' Game phases
     Private Enum GamePhase
@@ -224,7 +224,7 @@ Public Partial Class Form1
             ' gameStarted is True.
             InitializePlayers()
             gameStarted = True
-            gamePhase2 = GamePhase.Dealing
+            currentPhase = GamePhase.Dealing
             startButton.Enabled = False
             dealButton.Enabled = True
             statusLabel.Text = "Game started! Click 'Deal Cards' to begin."
@@ -299,7 +299,7 @@ Public Partial Class Form1
     End Sub
 
     Private Sub DealButton_Click(sender As Object, e As EventArgs) Handles dealButton.Click
-        If gamePhase2 = GamePhase.Dealing Then
+        If currentPhase = GamePhase.Dealing Then
             ' Clear previous hands
             For Each gamePlayer In players
                 ' Hands are cleared first so a repeated deal does not stack cards on old ones.
@@ -329,7 +329,7 @@ Public Partial Class Form1
             Next
 
             ' Update game state
-            gamePhase2 = GamePhase.Playing
+            currentPhase = GamePhase.Playing
             currentPlayerIndex = 0
             selectedCards.Clear()
             dealButton.Enabled = False
@@ -448,7 +448,7 @@ Public Partial Class Form1
             If currentPlayer.Hand.Count = 0 Then
                 ' The others keep their cards for Score Round; the turn has already passed on, so
                 ' the highlighted panel is the next player's.
-                gamePhase2 = GamePhase.Scoring
+                currentPhase = GamePhase.Scoring
                 playButton.Enabled = False
                 scoreButton.Enabled = True
                 statusLabel.Text = "Round complete! Click 'Score Round' to calculate scores."
@@ -484,7 +484,7 @@ Public Partial Class Form1
         ' Start new round
         InitializeDeck()
         ' A fresh 54-card deck is built and shuffled for each round.
-        gamePhase2 = GamePhase.Dealing
+        currentPhase = GamePhase.Dealing
         scoreButton.Enabled = False
         dealButton.Enabled = True
         UpdateScoreDisplay()
@@ -495,7 +495,7 @@ Public Partial Class Form1
     Private Sub ResetButton_Click(sender As Object, e As EventArgs) Handles resetButton.Click
         ' Reset game state
         gameStarted = False
-        gamePhase2 = GamePhase.NotStarted
+        currentPhase = GamePhase.NotStarted
         currentPlayerIndex = 0
         selectedCards.Clear()
 
