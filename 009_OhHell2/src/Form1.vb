@@ -43,12 +43,12 @@ Public Class Form1
     ''' flowPlayerPanels.
     ''' </summary>
     Public Sub New()
-        InitializeComponent2()
+        CreateControls()
         ' Initialize game after UI is ready
         InitializeGame()
 
     End Sub
-    Private Sub InitializeComponent2()
+    Private Sub CreateControls()
         ' Form properties
         Me.Text = "Oh Hell Card Game"
         Me.Size = New Size(1000, 800)
@@ -208,9 +208,9 @@ Public Class Form1
             ' Fisher–Yates step: Next(n + 1) returns 0 to n inclusive, so a card may stay in
             ' place. Each of the 52 orders is equally likely.
             Dim k = rng.Next(n + 1)
-            Dim value = deck(k)
+            Dim temp = deck(k)
             deck(k) = deck(n)
-            deck(n) = value
+            deck(n) = temp
         End While
     End Sub
 
@@ -398,7 +398,7 @@ Public Class Form1
         players(currentPlayerIndex).Hand.Remove(card)
 
         ' Display card in trick area
-        Dim pnlCard As New Label With {
+        Dim cardLabel As New Label With {
             .Text = $"{players(currentPlayerIndex).Name}: {button.Text}",
             .Size = New Size(100, 30), ' Wider to show player name
             .BackColor = button.BackColor,
@@ -406,7 +406,7 @@ Public Class Form1
             .Font = New Font("Arial", 8, FontStyle.Bold),
             .Location = New Point(10, 10 + (trickCards.Count - 1) * 35) ' Stack vertically
         }
-        trickPanel.Controls.Add(pnlCard)
+        trickPanel.Controls.Add(cardLabel)
 
         ' Move to next player
         Dim leader As Integer = currentPlayerIndex
@@ -632,13 +632,10 @@ Public Class Form1
                 Return
             End If
 
-            Dim bidText As String = txtBid.Text
             Dim bidValue As Integer = 0
-            ' After TryParse succeeds, the Parse below cannot throw on the same text.
-            If Integer.TryParse(bidText, bidValue) Then
-                Dim bid As Integer = Integer.Parse(txtBid.Text)
+            If Integer.TryParse(txtBid.Text, bidValue) Then
                 ' A bid can range from zero tricks up to every card in the hand.
-                If bid < 0 OrElse bid > cardsInRound Then
+                If bidValue < 0 OrElse bidValue > cardsInRound Then
                     MessageBox.Show($"Bid must be between 0 and {cardsInRound}", "Invalid Bid")
                     txtBid.Focus()
                     txtBid.SelectAll()
