@@ -2,7 +2,7 @@ Public Class BurroGame
     ' Game data
     Private deck As New List(Of Card)()
     Private discardPile As New List(Of Card)()
-    Private playerHand2 As New List(Of Card)()
+    Private _playerHand As New List(Of Card)()
 
     ' Game state
     Private currentSuit As String
@@ -14,7 +14,7 @@ Public Class BurroGame
     Public ReadOnly Property PlayerHand As List(Of Card)
         Get
             ' This returns the live list, so callers' changes alter the game's hand.
-            Return playerHand2
+            Return _playerHand
         End Get
     End Property
 

@@ -38,7 +38,7 @@ Public Class Form1
 
         ' Create status label
         lblStatus = New Label()
-        lblStatus.Location = New Point(CARD_SPACING, CARD_SPACING)
+        lblStatus.Location = New Point(20, 20)
         lblStatus.Size = New Size(400, 30)
         lblStatus.Font = New Font("Arial", 14, FontStyle.Bold)
         lblStatus.ForeColor = Color.White
@@ -47,7 +47,7 @@ Public Class Form1
 
         ' Create deck count label
         lblDeckCount = New Label()
-        lblDeckCount.Location = New Point(CARD_SPACING, 60)
+        lblDeckCount.Location = New Point(20, 60)
         lblDeckCount.Size = New Size(200, 20)
         lblDeckCount.Font = New Font("Arial", 10)
         lblDeckCount.ForeColor = Color.White
@@ -55,7 +55,7 @@ Public Class Form1
 
         ' Create discard count label
         lblDiscardCount = New Label()
-        lblDiscardCount.Location = New Point(CARD_SPACING, 85)
+        lblDiscardCount.Location = New Point(20, 85)
         lblDiscardCount.Size = New Size(200, 20)
         lblDiscardCount.Font = New Font("Arial", 10)
         lblDiscardCount.ForeColor = Color.White
@@ -175,7 +175,7 @@ Public Class Form1
             AddHandler handCardControl.Click, AddressOf PlayerCard_Click
             playerCards.Add(handCardControl)
             pnlPlayerHand.Controls.Add(handCardControl)
-            xPos += CARD_WIDTH + 20 ' Spacing between cards
+            xPos += CARD_WIDTH + CARD_SPACING
         Next
 
         ' Enable/disable draw button
