@@ -366,11 +366,6 @@ Public Class Form1
         
         ' Check if player must follow suit (Toepen rule)
         If discardPile.Count > 0 Then
-            Dim lastCard As String = discardPile.Last()
-            Dim lastValue As String = lastCard.Substring(0, lastCard.Length - 1)
-            Dim lastSuit As String = CStr(lastCard.Last())
-            
-            Dim playedValue As String = playedCard.Substring(0, playedCard.Length - 1)
             Dim playedSuit As String = CStr(playedCard.Last())
             
             ' If we have a current suit and the played card is not that suit, check if we have cards of that suit
