@@ -3,7 +3,7 @@ Public Class Form1
     Private players As New List(Of Player)
     Private currentPlayerIndex As Integer = 0
     Private currentCards As New List(Of Card)
-    Private deck2 As New Deck()
+    Private gameDeck As New Deck()
     Private gameStarted As Boolean = False
     ''' <summary>
     ''' Passes still wanted to clear the table: one from each other seat that held cards when the
@@ -70,11 +70,11 @@ Public Class Form1
         Private Sub InitializeDeck()
             cards.Clear()
             For Each suit In suits
-                For Rankvaluationcounter As Integer = 0 To ranks.Length - 1
+                For rankIndex As Integer = 0 To ranks.Length - 1
                     ' Value is the position in ranks plus 3. "3" gets 3, "10" gets 10, "A" gets 14
                     ' and "2" gets 15, which makes 2 the highest card.
-                    Dim value As Integer = Rankvaluationcounter + 3
-                    cards.Add(New Card(ranks(Rankvaluationcounter), suit, value))
+                    Dim value As Integer = rankIndex + 3
+                    cards.Add(New Card(ranks(rankIndex), suit, value))
                 Next
             Next
         End Sub
@@ -221,14 +221,14 @@ Public Class Form1
         players.Add(New Player("Computer 3", False))
 
         ' Shuffle and deal cards
-        deck2 = New Deck()
-        deck2.Shuffle()
+        gameDeck = New Deck()
+        gameDeck.Shuffle()
 
         ' Deal cards to players
-        While deck2.Count > 0
+        While gameDeck.Count > 0
             For Each player As Player In players
-                If deck2.Count > 0 Then
-                    player.Hand.Add(deck2.DealCard())
+                If gameDeck.Count > 0 Then
+                    player.Hand.Add(gameDeck.DealCard())
                 End If
             Next
         End While
