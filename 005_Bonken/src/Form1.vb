@@ -606,12 +606,7 @@ Public Class Form1
             End If
         Else
             ' Player has no cards: it draws one while the deck lasts, then the turn ends
-            If deck.Count > 0 Then
-                aiPlayer.Hand.Add(deck(0))
-                deck.RemoveAt(0)
-            End If
-            NextPlayer()
-            UpdateUI()
+            DrawFromDeck()
         End If
     End Sub
 
