@@ -429,13 +429,7 @@ Public Class Form1
         ' Update status display
         lblStatus.Text = $"Player {currentPlayer}'s turn. Cards: P1={player1Hand.Count}, P2={player2Hand.Count}"
         ' When the player on turn holds no card one rank from a pile, Spit! lays each player's next card.
-        Dim canPlay As Boolean = False
-        For Each card As Integer In If(currentPlayer = 1, player1Hand, player2Hand)
-            For i As Integer = 0 To 1
-                If centerPiles(i).Count = 0 OrElse IsValidPlay(centerPiles(i).Last(), card) Then canPlay = True
-            Next
-        Next
-        btnSpit.Enabled = Not canPlay
+        btnSpit.Enabled = Not If(currentPlayer = 1, player1Hand, player2Hand).Any(Function(c) centerPiles.Any(Function(p) p.Count = 0 OrElse IsValidPlay(p.Last(), c)))
 
         ' Check for win
         If player1Hand.Count = 0 Then
